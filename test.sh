@@ -27,7 +27,7 @@ status=${PIPESTATUS[0]}
 passed=0; failed=0
 while read -r t e f k; do
 	failed=$((failed + e + f)); passed=$((passed + t - f - k))
-done < <(sed -nE 's/.*Total: ([0-9]+), Errors: ([0-9]+), Failed: ([0-9]+), Skipped: ([0-9]+).*/\1 \2 \3 \4/p' /tmp/xunit-$$.log)
+done < <(sed -nE 's/.*Total: *([0-9]+), Errors: *([0-9]+), Failed: *([0-9]+), Skipped: *([0-9]+).*/\1 \2 \3 \4/p' /tmp/xunit-$$.log)
 rm -f /tmp/xunit-$$.log
 [ $status -ne 0 ] && [ $failed -eq 0 ] && failed=1
 echo "$passed passed, $failed failed"

@@ -59,7 +59,7 @@ namespace QuabeTro.Remoting
 				{
 					string assemblyName = serverUrlOrTypeName.Substring(0, commaPos).Trim();
 					string typeName = serverUrlOrTypeName.Substring(commaPos+1).Trim();
-					_server = Activator.CreateInstance(typeName, assemblyName).Unwrap() as IRemoteServer;
+					_server = Activator.CreateInstance(assemblyName, typeName).Unwrap() as IRemoteServer;
 				}
 				else
 				{

@@ -34,7 +34,9 @@ namespace QuabeTro.Common.Tests
 		{
 			ServerProxy proxy = new ServerProxy("QuabeTro.Common.Tests.EchoServer");
 			Assert.Equal(3, proxy.Invoke("add", new object[] { 1, 2 }));
-			Assert.Throws<ArgumentException>(() => new ServerProxy("System.Object, mscorlib"));
+			proxy = new ServerProxy("QuabeTro.Common.Tests, QuabeTro.Common.Tests.EchoServer");
+			Assert.Equal("echo:a", proxy.Invoke("Echo", new object[] { "a" }));
+			Assert.Throws<ArgumentException>(() => new ServerProxy("mscorlib, System.Object"));
 		}
 
 		[Fact]

@@ -1,11 +1,9 @@
 using System;
-using System.Collections.Specialized;
 using System.Configuration;
 using System.Diagnostics;
 using System.IO;
 using System.Net;
 using System.Net.Sockets;
-using System.Reflection;
 using System.Threading;
 
 namespace QuabeTro.DocumentApproval.Tests
@@ -31,6 +29,7 @@ namespace QuabeTro.DocumentApproval.Tests
 			ProcessStartInfo info = new ProcessStartInfo(file, arguments);
 			info.UseShellExecute = false;
 			info.RedirectStandardOutput = true;
+			info.RedirectStandardError = true;
 			Process process = Process.Start(info);
 			DateTime until = DateTime.Now.AddSeconds(60);
 			while (DateTime.Now < until)
@@ -72,9 +71,9 @@ namespace QuabeTro.DocumentApproval.Tests
 		{
 			ConnectionString = "Server=127.0.0.1," + Port + ";User ID=test;Password=test;Database=documents";
 			_server = Hosts.Start("mono", Path.Combine(Hosts.Root, "stubs/SqlServer/bin/Debug/net48/SqlServerStandIn.exe") + " " + Port, Port);
-			NameValueCollection settings = ConfigurationManager.AppSettings;
-			typeof(NameObjectCollectionBase).GetProperty("IsReadOnly", BindingFlags.Instance | BindingFlags.NonPublic).SetValue(settings, false, null);
-			settings["ConnectionString"] = ConnectionString;
+			File.WriteAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "stand-in.config"),
+				"<appSettings><add key=\"ConnectionString\" value=\"" + ConnectionString + "\" /></appSettings>");
+			ConfigurationManager.RefreshSection("appSettings");
 		}
 
 		public void Dispose()

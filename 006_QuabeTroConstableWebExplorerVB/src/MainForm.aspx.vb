@@ -472,10 +472,10 @@ Public Class MainForm
         ' Moves the drop-down to the state reached after the action, so the next postback starts
         ' from that state.
         Me.ctlStateForView.SelectedValue = Me._Policy.CurrentState.Id
-        Me.ctlAvailableActions.DataSource = Me.MakeDataTable(_Policy.GetDefinedActionRules(VisibleOption.Indefinite, EnabledOption.Indefinite))
+        Me.ctlAvailableActions.DataSource = Me.MakeDataTable(_Policy.GetDefinedActionRules(VisibleOption.Any, EnabledOption.Any))
         Me.ctlAvailableActions.DataBind()
 
-        Me.ctlAvailableProperties.DataSource = Me.MakeDataTable(_Policy.GetDefinedPropertyRules(VisibleOption.Indefinite, EnabledOption.Indefinite))
+        Me.ctlAvailableProperties.DataSource = Me.MakeDataTable(_Policy.GetDefinedPropertyRules(VisibleOption.Any, EnabledOption.Any))
         Me.ctlAvailableProperties.DataBind()
     End Sub
 
@@ -544,7 +544,7 @@ Public Class MainForm
         Dim result As StringBuilder
         result = New StringBuilder
 
-        actionRules = Me._Policy.GetDefinedActionRules(VisibleOption.Indefinite, EnabledOption.Indefinite)
+        actionRules = Me._Policy.GetDefinedActionRules(VisibleOption.Any, EnabledOption.Any)
 
         Dim item As ListItem
         For Each item In Me.ctlRolesForView.Items

@@ -1,0 +1,1 @@
+<%@ Application Inherits="QuabeTro.Constable.WebExplorerVB.Global" %>

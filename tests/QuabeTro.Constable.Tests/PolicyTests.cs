@@ -1,5 +1,6 @@
 using System;
 using System.Data;
+using System.Diagnostics;
 using System.IO;
 using System.Runtime.Serialization;
 using System.Runtime.Serialization.Formatters.Binary;
@@ -149,8 +150,15 @@ namespace QuabeTro.Constable.Tests
 			Assert.False(principal.IsInRole("Reviewer"));
 			Assert.False(principal.IsInRole(null));
 
+			// A Windows role asks the operating system account: its primary group holds it.
+			ProcessStartInfo info = new ProcessStartInfo("id", "-gn");
+			info.UseShellExecute = false;
+			info.RedirectStandardOutput = true;
+			string group = Process.Start(info).StandardOutput.ReadToEnd().Trim();
 			ExtendedPrincipal windows = new ExtendedPrincipal();
+			windows.Roles.Add(new WindowsRole(group));
 			windows.Roles.Add(new WindowsRole("no-such-group-here"));
+			Assert.True(windows.IsInRole(group));
 			Assert.False(windows.IsInRole("no-such-group-here"));
 			AuthorizationPolicy policy = Load("New", "Author");
 			policy.CurrentPrincipal = principal;

@@ -38,7 +38,8 @@ namespace QuabeTro.DocumentApproval.Tests
 		}
 	}
 
-	public class DataAccessTests : IClassFixture<SqlServerFixture>
+	[Collection("SQL Server")]
+	public class DataAccessTests
 	{
 		private SqlServerFixture _sql;
 

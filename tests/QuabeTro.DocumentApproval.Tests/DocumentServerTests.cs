@@ -18,7 +18,8 @@ namespace QuabeTro.DocumentApproval.Tests
 	/// <summary>
 	/// DocumentServer in this process, called as its callers do, through ServerProxy.
 	/// </summary>
-	public class DocumentServerTests : IClassFixture<SqlServerFixture>
+	[Collection("SQL Server")]
+	public class DocumentServerTests
 	{
 		private SqlServerFixture _sql;
 		private ServerProxy _server = new ServerProxy("QuabeTro.DocumentApproval.Server, QuabeTro.DocumentApproval.Server.DocumentServer");
@@ -163,7 +164,8 @@ namespace QuabeTro.DocumentApproval.Tests
 	/// DocumentServer published by ASP.NET at DocumentServer.rem (run-web.sh), with a copy of its
 	/// folder whose web.config points at this test's SQL Server stand-in.
 	/// </summary>
-	public class HostedDocumentServerTests : IClassFixture<SqlServerFixture>, IDisposable
+	[Collection("SQL Server")]
+	public class HostedDocumentServerTests : IDisposable
 	{
 		private SqlServerFixture _sql;
 		private string _folder;

@@ -58,6 +58,14 @@ namespace QuabeTro.DocumentApproval.Tests
 	}
 
 	/// <summary>
+	/// Every test class of this assembly shares one stand-in, so the setting names a live one.
+	/// </summary>
+	[Xunit.CollectionDefinition("SQL Server")]
+	public class SqlServerCollection : Xunit.ICollectionFixture<SqlServerFixture>
+	{
+	}
+
+	/// <summary>
 	/// The SQL Server stand-in, and this domain's ConnectionString pointing at it (the setting
 	/// DocumentServer reads).
 	/// </summary>

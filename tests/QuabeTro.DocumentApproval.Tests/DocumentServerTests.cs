@@ -57,12 +57,11 @@ namespace QuabeTro.DocumentApproval.Tests
 		}
 
 		/// <summary>
-		/// The document as a client sends it back: without the policy column, with a new title.
+		/// The document as a client sends it back, policy column included, with a new title.
 		/// </summary>
-		private static DataSet Edited(DataSet document, string title)
+		internal static DataSet Edited(DataSet document, string title)
 		{
 			DataSet copy = document.Copy();
-			copy.Tables[0].Columns.Remove("DocPolicy");
 			copy.Tables[0].Rows[0]["title"] = title;
 			return copy;
 		}
@@ -218,10 +217,16 @@ namespace QuabeTro.DocumentApproval.Tests
 			DataTable found = ((DataSet)_server.Invoke("LookupDocuments", new object[] { "hosted", "", "", "" })).Tables[0];
 			Assert.Equal(1, found.Rows.Count);
 
-			DataRow row = ((DataSet)_server.Invoke("OpenDocument", new object[] { id.ToString() })).Tables[0].Rows[0];
-			AuthorizationPolicy documentPolicy = (AuthorizationPolicy)row["DocPolicy"];
+			DataSet document = (DataSet)_server.Invoke("OpenDocument", new object[] { id.ToString() });
+			AuthorizationPolicy documentPolicy = (AuthorizationPolicy)document.Tables[0].Rows[0]["DocPolicy"];
 			Assert.Equal("Locked", documentPolicy.CurrentState.Id);
 			Assert.Equal(13, documentPolicy.ActionRules.Count);
+
+			// The document goes back with its policy; the anonymous caller is no Author.
+			TargetInvocationException denied = Assert.Throws<TargetInvocationException>(() =>
+				_server.Invoke("ExecuteDocumentAction", new object[] { "Unlock", DocumentServerTests.Edited(document, "changed") }));
+			Assert.IsType<PermissionDeniedException>(denied.InnerException);
+			Assert.Equal("hosted", new DocumentDataBase(_sql.ConnectionString, false).ReadDocument(id).Tables[0].Rows[0]["title"]);
 		}
 	}
 }

@@ -33,10 +33,6 @@ namespace QuabeTro.Constable.Model {
             List.Remove(LookupItemById(id, true));
         }
 
-        protected NamedObjectBase GetItem(string id) {
-            return LookupItemById(id, true);
-        }
-
         protected override void OnValidate(object value) {
             base.OnValidate(value);
             if(!ItemType.IsInstanceOfType(value))
@@ -67,7 +63,7 @@ namespace QuabeTro.Constable.Model {
         }
 
         public State this[string id] {
-            get { return (State)GetItem(id); }
+            get { return (State)LookupItemById(id, true); }
         }
 
         public int Add(State state) {
@@ -95,7 +91,7 @@ namespace QuabeTro.Constable.Model {
         }
 
         public Role this[string id] {
-            get { return (Role)GetItem(id); }
+            get { return (Role)LookupItemById(id, true); }
         }
 
         public int Add(Role role) {
@@ -123,7 +119,7 @@ namespace QuabeTro.Constable.Model {
         }
 
         public Action this[string id] {
-            get { return (Action)GetItem(id); }
+            get { return (Action)LookupItemById(id, true); }
         }
 
         public int Add(Action action) {
@@ -151,7 +147,7 @@ namespace QuabeTro.Constable.Model {
         }
 
         public Property this[string id] {
-            get { return (Property)GetItem(id); }
+            get { return (Property)LookupItemById(id, true); }
         }
 
         public int Add(Property property) {

@@ -85,6 +85,9 @@ namespace QuabeTro.Common.Tests
 			UndoEngine.UndoGroup group = engine.BeginUndoGroup("edit");
 			c.Value = "a";
 			c.Change(CollectionChangeType.Add, 0, "x");
+			c.Value = "b";
+			c.Change(CollectionChangeType.Add, 1, "y");
+			c.Change(CollectionChangeType.Remove, 0, "x");
 			Assert.Throws<UndoException>(() => engine.Undo());
 			group.Commit();
 			Assert.Equal(1, engine.UndoItems.Count);
@@ -92,6 +95,10 @@ namespace QuabeTro.Common.Tests
 			engine.Undo();
 			Assert.Equal("", c.Value);
 			Assert.Empty(c.Items);
+			engine.Redo();
+			Assert.Equal("b", c.Value);
+			Assert.Equal(new object[] { "y" }, c.Items.ToArray());
+			engine.Undo();
 
 			group = engine.BeginUndoGroup();
 			c.Value = "lost";

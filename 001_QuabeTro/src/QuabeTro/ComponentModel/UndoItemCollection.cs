@@ -36,12 +36,12 @@ namespace QuabeTro.ComponentModel
         }
 
         /// <summary>
-        /// Items are undone in recording order, the same order Redo uses.
+        /// Items are undone last to first, the reverse of the recording order Redo uses.
         /// </summary>
         public void Undo()
         {
             TraceHelper.TraceVerbose("Undoing:");
-            for (int i = 0; i < this.Count; i++)
+            for (int i = this.Count - 1; i >= 0; i--)
             {
                 IUndoItem item = this[i];
                 TraceHelper.TraceVerbose("  Item#{0}: {1} [{2}]", i, item.Label, item.GetType().FullName);

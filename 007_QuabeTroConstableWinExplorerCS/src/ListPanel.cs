@@ -370,7 +370,7 @@ namespace QuabeTro.Constable.WinExplorerCS
 			this.ctlAdd.BackColor = System.Drawing.SystemColors.Control;
 			this.ctlAdd.Location = new System.Drawing.Point(120, 24);
 			this.ctlAdd.Name = "ctlAdd";
-			this.ctlAdd.Size = new System.Drawing.Size(64, 20);
+			this.ctlAdd.Size = new System.Drawing.Size(64, 23);
 			this.ctlAdd.TabIndex = 2;
 			this.ctlAdd.Text = "Add";
 			this.ctlAdd.Click += new System.EventHandler(this.ctlAdd_Click);
@@ -390,7 +390,7 @@ namespace QuabeTro.Constable.WinExplorerCS
 			this.ctlRemove.BackColor = System.Drawing.SystemColors.Control;
 			this.ctlRemove.Location = new System.Drawing.Point(120, 176);
 			this.ctlRemove.Name = "ctlRemove";
-			this.ctlRemove.Size = new System.Drawing.Size(64, 20);
+			this.ctlRemove.Size = new System.Drawing.Size(64, 23);
 			this.ctlRemove.TabIndex = 5;
 			this.ctlRemove.Text = "Remove";
 			this.ctlRemove.Click += new System.EventHandler(this.ctlRemove_Click);
@@ -411,7 +411,7 @@ namespace QuabeTro.Constable.WinExplorerCS
 			this.ctlClearAll.Anchor = (System.Windows.Forms.AnchorStyles.Bottom | System.Windows.Forms.AnchorStyles.Left);
 			this.ctlClearAll.Location = new System.Drawing.Point(8, 176);
 			this.ctlClearAll.Name = "ctlClearAll";
-			this.ctlClearAll.Size = new System.Drawing.Size(64, 20);
+			this.ctlClearAll.Size = new System.Drawing.Size(64, 23);
 			this.ctlClearAll.TabIndex = 4;
 			this.ctlClearAll.Text = "Clear All";
 			this.ctlClearAll.Click += new System.EventHandler(this.ctlClearAll_Click);

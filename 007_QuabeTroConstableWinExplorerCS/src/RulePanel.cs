@@ -89,7 +89,7 @@ namespace QuabeTro.Constable.WinExplorerCS
 			this.ctlAdd.Anchor = ((System.Windows.Forms.AnchorStyles)((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Right)));
 			this.ctlAdd.Location = new System.Drawing.Point(352, 64);
 			this.ctlAdd.Name = "ctlAdd";
-			this.ctlAdd.Size = new System.Drawing.Size(64, 20);
+			this.ctlAdd.Size = new System.Drawing.Size(64, 23);
 			this.ctlAdd.TabIndex = 6;
 			this.ctlAdd.Text = "Add";
 			//
@@ -98,7 +98,7 @@ namespace QuabeTro.Constable.WinExplorerCS
 			this.ctlRemove.Anchor = ((System.Windows.Forms.AnchorStyles)((System.Windows.Forms.AnchorStyles.Bottom | System.Windows.Forms.AnchorStyles.Right)));
 			this.ctlRemove.Location = new System.Drawing.Point(352, 176);
 			this.ctlRemove.Name = "ctlRemove";
-			this.ctlRemove.Size = new System.Drawing.Size(64, 20);
+			this.ctlRemove.Size = new System.Drawing.Size(64, 23);
 			this.ctlRemove.TabIndex = 8;
 			this.ctlRemove.Text = "Remove";
 			//
@@ -171,7 +171,7 @@ namespace QuabeTro.Constable.WinExplorerCS
 			//
 			this.ctlClearAll.Location = new System.Drawing.Point(8, 176);
 			this.ctlClearAll.Name = "ctlClearAll";
-			this.ctlClearAll.Size = new System.Drawing.Size(64, 20);
+			this.ctlClearAll.Size = new System.Drawing.Size(64, 23);
 			this.ctlClearAll.TabIndex = 8;
 			this.ctlClearAll.Text = "Clear All";
 			//

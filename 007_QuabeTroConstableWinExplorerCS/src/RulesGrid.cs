@@ -155,8 +155,8 @@ namespace QuabeTro.Constable.WinExplorerCS
 		private Label GetLabel(int index, string id)
 		{
 			Label label = new Label();
-			// Each row is 20 pixels high with a 5 pixel top margin; row 3 sits at 3 * 20 + 5 = 65.
-			label.Top = index * 20 + 5;
+			// Each row is 24 pixels high with a 5 pixel top margin; row 3 sits at 3 * 24 + 5 = 77.
+			label.Top = index * 24 + 5;
 			label.Left = 0;
 			label.Width = 100;
 			label.Height = 20;
@@ -168,7 +168,7 @@ namespace QuabeTro.Constable.WinExplorerCS
 		private CheckBox GetCheckBox(int index, bool @checked)
 		{
 			CheckBox checkBox = new CheckBox();
-			checkBox.Top = index * 20 + 5;
+			checkBox.Top = index * 24 + 5;
 			checkBox.Left = 105;
 			checkBox.Width = 60;
 			checkBox.Height = 20;
@@ -182,10 +182,10 @@ namespace QuabeTro.Constable.WinExplorerCS
 		private Button GetButton(int index, string id)
 		{
 			Button button = new Button();
-			button.Top = index * 20 + 5;
+			button.Top = index * 24 + 5;
 			button.Left = 200;
 			button.Width = 64;
-			button.Height = 20;
+			button.Height = 23;
 			button.Text = "Execute";
 			// The id travels in Tag so one shared click handler can tell which row was pressed.
 			button.Tag = id;

@@ -202,7 +202,7 @@ namespace QuabeTro.Constable.WinExplorerCS
 			// 
 			this.ctlLoadXml.Location = new System.Drawing.Point(8, 24);
 			this.ctlLoadXml.Name = "ctlLoadXml";
-			this.ctlLoadXml.Size = new System.Drawing.Size(64, 20);
+			this.ctlLoadXml.Size = new System.Drawing.Size(64, 23);
 			this.ctlLoadXml.TabIndex = 1;
 			this.ctlLoadXml.Text = "&Load";
 			// 

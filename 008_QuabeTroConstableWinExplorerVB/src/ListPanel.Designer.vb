@@ -49,7 +49,7 @@ Partial Class ListPanel
         Me.ctlAdd.BackColor = System.Drawing.SystemColors.Control
         Me.ctlAdd.Location = New System.Drawing.Point(120, 24)
         Me.ctlAdd.Name = "ctlAdd"
-        Me.ctlAdd.Size = New System.Drawing.Size(64, 20)
+        Me.ctlAdd.Size = New System.Drawing.Size(64, 23)
         Me.ctlAdd.TabIndex = 2
         Me.ctlAdd.Text = "Add"
         '
@@ -69,7 +69,7 @@ Partial Class ListPanel
         Me.ctlRemove.BackColor = System.Drawing.SystemColors.Control
         Me.ctlRemove.Location = New System.Drawing.Point(120, 176)
         Me.ctlRemove.Name = "ctlRemove"
-        Me.ctlRemove.Size = New System.Drawing.Size(64, 20)
+        Me.ctlRemove.Size = New System.Drawing.Size(64, 23)
         Me.ctlRemove.TabIndex = 5
         Me.ctlRemove.Text = "Remove"
         '
@@ -89,7 +89,7 @@ Partial Class ListPanel
         Me.ctlClearAll.Anchor = (System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Left)
         Me.ctlClearAll.Location = New System.Drawing.Point(8, 176)
         Me.ctlClearAll.Name = "ctlClearAll"
-        Me.ctlClearAll.Size = New System.Drawing.Size(64, 20)
+        Me.ctlClearAll.Size = New System.Drawing.Size(64, 23)
         Me.ctlClearAll.TabIndex = 4
         Me.ctlClearAll.Text = "Clear All"
         '

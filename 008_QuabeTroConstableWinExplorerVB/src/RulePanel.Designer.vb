@@ -58,7 +58,7 @@ Partial Class RulePanel
         Me.ctlAdd.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.ctlAdd.Location = New System.Drawing.Point(352, 64)
         Me.ctlAdd.Name = "ctlAdd"
-        Me.ctlAdd.Size = New System.Drawing.Size(64, 20)
+        Me.ctlAdd.Size = New System.Drawing.Size(64, 23)
         Me.ctlAdd.TabIndex = 6
         Me.ctlAdd.Text = "Add"
         '
@@ -67,7 +67,7 @@ Partial Class RulePanel
         Me.ctlRemove.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.ctlRemove.Location = New System.Drawing.Point(352, 176)
         Me.ctlRemove.Name = "ctlRemove"
-        Me.ctlRemove.Size = New System.Drawing.Size(64, 20)
+        Me.ctlRemove.Size = New System.Drawing.Size(64, 23)
         Me.ctlRemove.TabIndex = 9
         Me.ctlRemove.Text = "Remove"
         '
@@ -141,7 +141,7 @@ Partial Class RulePanel
         '
         Me.ctlClearAll.Location = New System.Drawing.Point(8, 176)
         Me.ctlClearAll.Name = "ctlClearAll"
-        Me.ctlClearAll.Size = New System.Drawing.Size(64, 20)
+        Me.ctlClearAll.Size = New System.Drawing.Size(64, 23)
         Me.ctlClearAll.TabIndex = 8
         Me.ctlClearAll.Text = "Clear All"
         '

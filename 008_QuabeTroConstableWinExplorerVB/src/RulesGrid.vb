@@ -111,8 +111,8 @@ Public Class RulesGrid
 
     Private Function GetLabel(ByVal index As Integer, ByVal id As String) As Label
         Dim lbl As New Label()
-        ' Rows are 20 pixels apart with a 5 pixel margin, so index 3 sits at top 65.
-        lbl.Top = index * 20 + 5
+        ' Rows are 24 pixels apart with a 5 pixel margin, so index 3 sits at top 77.
+        lbl.Top = index * 24 + 5
         lbl.Left = 0
         lbl.Width = 100
         lbl.Height = 20
@@ -124,7 +124,7 @@ Public Class RulesGrid
 
     Private Function GetCheckBox(ByVal index As Integer, ByVal checked As Boolean) As CheckBox
         Dim box As New CheckBox()
-        box.Top = index * 20 + 5
+        box.Top = index * 24 + 5
         box.Left = 105
         box.Width = 60
         box.Height = 20
@@ -138,10 +138,10 @@ Public Class RulesGrid
 
     Private Function GetButton(ByVal index As Integer, ByVal id As String) As Button
         Dim btn As New System.Windows.Forms.Button()
-        btn.Top = index * 20 + 5
+        btn.Top = index * 24 + 5
         btn.Left = 200
         btn.Width = 64
-        btn.Height = 20
+        btn.Height = 23
 
         btn.Text = "Execute"
         ' The id rides on Tag so the click handler needs no row lookup.

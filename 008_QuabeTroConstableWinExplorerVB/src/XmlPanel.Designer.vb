@@ -97,7 +97,7 @@ Partial Class XmlPanel
         '
         Me.ctlLoadXml.Location = New System.Drawing.Point(8, 24)
         Me.ctlLoadXml.Name = "ctlLoadXml"
-        Me.ctlLoadXml.Size = New System.Drawing.Size(64, 20)
+        Me.ctlLoadXml.Size = New System.Drawing.Size(64, 23)
         Me.ctlLoadXml.TabIndex = 1
         Me.ctlLoadXml.Text = "&Load"
         '

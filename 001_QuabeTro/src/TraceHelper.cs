@@ -43,9 +43,8 @@ internal sealed class TraceHelper
 			}
 			string args2 = string.Format(format, args);
 
-			// Milliseconds are not zero-padded, so 5 ms prints as "12:00:00.5"; the two
-			// DateTime.Now reads may also straddle a second.
-			string time = string.Format("{0:HH:mm:ss}.{1}", DateTime.Now, DateTime.Now.Millisecond);
+			// One clock read, with milliseconds zero-padded: 5 ms prints as "12:00:00.005".
+			string time = string.Format("{0:HH:mm:ss.fff}", DateTime.Now);
 			string thread = string.Format("0x{0:X}", Thread.CurrentThread.GetHashCode());
 			Trace.WriteLine(string.Format("[{0}][{1}] {2}: {3}", thread, time, type, args2), TraceCategory);
 		

@@ -92,7 +92,7 @@ internal sealed class TraceHelper
 
             string message = string.Format(format, args);
 	string ts = 
-                string.Format("{0:HH:mm:ss}.{1}", DateTime.Now, DateTime.Now.Millisecond);
+                string.Format("{0:HH:mm:ss.fff}", DateTime.Now);
 	string thisId = 
                 string.Format("0x{0:X}", Thread.CurrentThread.GetHashCode());
 

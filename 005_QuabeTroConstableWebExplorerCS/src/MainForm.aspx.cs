@@ -535,14 +535,15 @@ namespace QuabeTro.Constable.WebExplorerCS
 			webPanel.Visible = true;
 		}
 		/// <summary>
-		/// Shows the XML panel and hides only the edit panel. Escaping &lt; and &gt; makes the tags
-		/// display as text inside the pre block.
+		/// Shows the XML panel and hides only the edit panel. Escaping &amp;, &lt; and &gt; makes the
+		/// tags and entities display as text inside the pre block.
 		/// </summary>
 		private void LoadResultXml ()
 		{
 			panelEdit.Visible = false;
 			panelXml.Visible = true;
 			string xml = AuthorizationPolicyLoader.GetXml (_Policy);
+			xml = xml.Replace ("&","&amp;");
 			xml = xml.Replace ("<","&lt;");
 			xml = xml.Replace (">","&gt;");
 			ctlXmlResult.Text = string.Format ("<pre>{0}</pre>", xml);

@@ -415,14 +415,15 @@ Public Class MainForm
     End Sub
 
     ''' <summary>
-    ''' Shows the XML panel directly, without changing the tab styling. Only '&lt;' and '&gt;' are
-    ''' replaced, so tags display as text inside the &lt;pre&gt; block.
+    ''' Shows the XML panel directly, without changing the tab styling. '&amp;', '&lt;' and '&gt;'
+    ''' are replaced, so tags and entities display as text inside the &lt;pre&gt; block.
     ''' </summary>
     Private Sub LoadResultXml()
         Me.panelEdit.Visible = False
         Me.panelXml.Visible = True
 
         Dim xml As String = AuthorizationPolicyLoader.GetXml(Me._Policy)
+        xml = xml.Replace("&", "&amp;")
         xml = xml.Replace("<", "&lt;")
         xml = xml.Replace(">", "&gt;")
         Me.ctlXmlResult.Text = String.Format("<pre>{0}</pre>", xml)

@@ -121,7 +121,7 @@ namespace QuabeTro.Constable.WinExplorerCS
 				{
 					if (ctlList.SelectedIndex >= 0)
 					{
-						Point p = ctlList.PointToScreen(ctlList.Location);
+						Point p = ctlList.Parent.PointToScreen(ctlList.Location);
 
 						ShowNamedObjectEditor(ctlList.SelectedIndex, p.Y, p.X);
 					}
@@ -144,9 +144,9 @@ namespace QuabeTro.Constable.WinExplorerCS
 
 				int itemIndex = ctlList.IndexFromPoint(e.X ,e.Y);
 
-				// IndexFromPoint returns -1 below the last item, and then the selection is left
-				// unchanged.
-				if (itemIndex < 0)
+				// Below the last item IndexFromPoint returns -1 or, from the Windows list control,
+				// an index past the last item; the selection is then left unchanged.
+				if (itemIndex < 0 || itemIndex >= ctlList.Items.Count)
 					return;
 
 				ctlList.SelectedIndex = itemIndex;

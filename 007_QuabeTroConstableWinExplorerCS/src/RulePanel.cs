@@ -427,9 +427,9 @@ namespace QuabeTro.Constable.WinExplorerCS
 				if ((((e.Modifiers == 0) && (e.KeyCode == Keys.Enter)) || ((e.Modifiers == 0) && (e.KeyCode == Keys.Space))) && ctlList.SelectedIndex >= 0)
 				{
 					Point point = new Point(0, 0);
-					// ctlList.Location is relative to this panel, not to the list, so the point is
-					// the list's own offset added to its screen origin.
-					point = ctlList.PointToScreen(ctlList.Location);
+					// ctlList.Location is relative to this panel, so the panel converts it to the
+					// list's screen position.
+					point = ctlList.Parent.PointToScreen(ctlList.Location);
 					// Show Rule editor
 					ShowRuleEditor(ctlList.SelectedIndex, point.Y, point.X);
 				}
@@ -453,7 +453,7 @@ namespace QuabeTro.Constable.WinExplorerCS
 
 				int itemIndex = ctlList.IndexFromPoint(e.X, e.Y);
 
-				if (itemIndex < 0)
+				if (itemIndex < 0 || itemIndex >= ctlList.Items.Count)
 					return;
 			
 				ctlList.SelectedIndex = itemIndex;

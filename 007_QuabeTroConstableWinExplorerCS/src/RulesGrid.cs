@@ -75,10 +75,13 @@ namespace QuabeTro.Constable.WinExplorerCS
 
 		/// <summary>
 		/// Rebuilds every child control from scratch; any other collection type leaves the grid
-		/// empty apart from cleared controls.
+		/// empty.
 		/// </summary>
 		private void DataBind()
 		{
+			// The old rows are disposed, which frees their handles and click handlers.
+			for (int i = Controls.Count - 1; i >= 0; i--)
+				Controls[i].Dispose();
 			Controls.Clear();
 
 			if (_Source is ActionRuleCollection)

@@ -144,7 +144,7 @@ Public Class ListPanel
                     Not (e.Modifiers = 0 AndAlso e.KeyCode = Keys.Space) _
             Then Exit Sub
             If ctlList.SelectedIndex < 0 Then Exit Sub
-            Dim buttonPosition As Point = ctlList.PointToScreen(ctlList.Location)
+            Dim buttonPosition As Point = ctlList.Parent.PointToScreen(ctlList.Location)
             ShowNamedObjectEditor(ctlList.SelectedIndex, buttonPosition.Y, buttonPosition.X)
         Catch ex As Exception
             WinExplorerHelper.ThrowError(ex)
@@ -159,9 +159,10 @@ Public Class ListPanel
         Try
             ' Gives the list focus so later key presses reach ctlList_KeyDown.
             ctlList.Select()
-            ' Returns a negative index when the click is below the last item.
+            ' Below the last item it returns -1 or, from the Windows list control, an index past
+            ' the last item.
             selectedItemIndex = ctlList.IndexFromPoint(e.X, e.Y)
-            If selectedItemIndex < 0 Then Exit Sub
+            If selectedItemIndex < 0 OrElse selectedItemIndex >= ctlList.Items.Count Then Exit Sub
             ' Any button selects the item. Only the right button opens the editor.
             ctlList.SelectedIndex = selectedItemIndex
             If e.Button <> MouseButtons.Right Then Exit Sub

@@ -211,7 +211,7 @@ Partial Public Class RulePanel
             ' modifiers.
             If e.Modifiers = Keys.None AndAlso e.KeyCode = Keys.Enter OrElse e.Modifiers = Keys.None AndAlso e.KeyCode = Keys.Space Then
                 If ctlList.SelectedIndex >= 0 Then
-                    Dim pos As Point = ctlList.PointToScreen(Me.ctlList.Location)
+                    Dim pos As Point = ctlList.Parent.PointToScreen(Me.ctlList.Location)
                     ShowRuleEditor(ctlList.SelectedIndex, pos.Y, pos.X)
                 End If
             End If
@@ -222,11 +222,12 @@ Partial Public Class RulePanel
 
     Private Sub ctlList_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles ctlList.MouseDown
         Try
-            ' IndexFromPoint returns -1 below the last item, and such clicks are ignored. Setting
-            ' SelectedIndex makes a right click select the item before the editor opens.
+            ' Below the last item IndexFromPoint returns -1 or, from the Windows list control, an
+            ' index past the last item, and such clicks are ignored. Setting SelectedIndex makes a
+            ' right click select the item before the editor opens.
             ctlList.Select()
             Dim index As Integer = ctlList.IndexFromPoint(e.X, e.Y)
-            If index < 0 Then Return
+            If index < 0 OrElse index >= ctlList.Items.Count Then Return
             ctlList.SelectedIndex = index
             If e.Button = MouseButtons.Right Then
                 ShowRuleEditor(index, MousePosition.Y, MousePosition.X)

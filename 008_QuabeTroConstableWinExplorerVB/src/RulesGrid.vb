@@ -41,6 +41,10 @@ Public Class RulesGrid
         End If
 
         ' Rows are rebuilt from scratch, so a collection of any other type leaves the grid empty.
+        ' The old rows are disposed, which frees their handles and click handlers.
+        For i As Integer = Me.Controls.Count - 1 To 0 Step -1
+            Me.Controls(i).Dispose()
+        Next
         Me.Controls.Clear()
 
         If TypeOf _Source Is ActionRuleCollection Then

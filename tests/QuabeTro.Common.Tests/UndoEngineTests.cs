@@ -36,6 +36,28 @@ namespace QuabeTro.Common.Tests
 			else Items.Clear();
 			InstanceChanged(Items, e);
 		}
+
+		public void Touch()
+		{
+			ChangeEventArgs e = new UnrecordedChangeEventArgs();
+			InstanceChanging(this, e);
+			InstanceChanged(this, e);
+		}
+	}
+
+	/// <summary>
+	/// A change whose undo manager declines to record it.
+	/// </summary>
+	class UnrecordedChangeEventArgs : ChangeEventArgs
+	{
+		public override ChangeUndoManager CreateChangeUndoManager() { return new DecliningUndoManager(); }
+	}
+
+	class DecliningUndoManager : ChangeUndoManager
+	{
+		public override bool Initialize(object sender, ChangeEventArgs e, string changeLabel) { return false; }
+		public override void Undo() {}
+		public override void Redo() {}
 	}
 
 	public class UndoEngineTests
@@ -54,6 +76,8 @@ namespace QuabeTro.Common.Tests
 			Assert.False(engine.CanUndo);
 			engine.Redo();
 			Assert.Equal("a", c.Value);
+			c.Value = "z";
+			Assert.False(engine.CanRedo);
 		}
 
 		[Fact]
@@ -82,8 +106,10 @@ namespace QuabeTro.Common.Tests
 		{
 			Changeable c = new Changeable();
 			UndoEngine engine = new UndoEngine(c);
+			engine.RecordingExpirationInterval = TimeSpan.FromMilliseconds(1);
 			UndoEngine.UndoGroup group = engine.BeginUndoGroup("edit");
 			c.Value = "a";
+			System.Threading.Thread.Sleep(10);
 			c.Change(CollectionChangeType.Add, 0, "x");
 			c.Value = "b";
 			c.Change(CollectionChangeType.Add, 1, "y");
@@ -101,6 +127,8 @@ namespace QuabeTro.Common.Tests
 			engine.Undo();
 
 			group = engine.BeginUndoGroup();
+			c.Touch();
+			Assert.True(engine.IsRecording);
 			c.Value = "lost";
 			Assert.True(group.Rollback());
 			Assert.Equal(0, engine.UndoItems.Count);

@@ -92,6 +92,11 @@ namespace QuabeTro.Constable.Tests
 			Assert.Contains("authorizationPolicy", wrongRoot.Message);
 		}
 
+		static string Body(string xml)
+		{
+			return xml.Substring(xml.IndexOf("<authorizationPolicy"));
+		}
+
 		[Fact]
 		public void GetXmlAndSaveToFileRoundTrip()
 		{
@@ -99,7 +104,8 @@ namespace QuabeTro.Constable.Tests
 			policy.CurrentState = policy.States["Draft"];
 			string xml = AuthorizationPolicyLoader.GetXml(policy);
 			AuthorizationPolicy again = AuthorizationPolicyLoader.LoadFromXml(xml);
-			Assert.Equal(xml, AuthorizationPolicyLoader.GetXml(again));
+			// The leading comments carry the time of writing, which may tick between the calls.
+			Assert.Equal(Body(xml), Body(AuthorizationPolicyLoader.GetXml(again)));
 			Assert.Equal("Draft", again.CurrentState.Id);
 			Assert.Equal("In review", again.States["InReview"].Name);
 
@@ -107,7 +113,7 @@ namespace QuabeTro.Constable.Tests
 			try
 			{
 				AuthorizationPolicyLoader.SaveToFile(again, file);
-				Assert.Equal(xml, AuthorizationPolicyLoader.GetXml(AuthorizationPolicyLoader.LoadFromFile(file)));
+				Assert.Equal(Body(xml), Body(AuthorizationPolicyLoader.GetXml(AuthorizationPolicyLoader.LoadFromFile(file))));
 			}
 			finally
 			{
@@ -123,10 +129,13 @@ namespace QuabeTro.Constable.Tests
 			try
 			{
 				AuthorizationPolicy policy = AuthorizationPolicyLoader.LoadFromXml("<authorizationPolicy id='p'>" +
-					"<role id='a' type='Custom' level='high'/><role id='b' type='No.Such.Type'/></authorizationPolicy>");
+					"<role id='a' type='Custom' level='high'/><role id='b' type='No.Such.Type'/>" +
+					"<role id='c' type='System.Text.StringBuilder, mscorlib'/></authorizationPolicy>");
 				Assert.Equal("high", ((CustomRole)policy.Roles["a"]).Level);
 				Assert.Equal(typeof(Role), policy.Roles["b"].GetType());
 				Assert.IsType<TypeLoadException>(resolver.Failures[0]);
+				Assert.Equal(typeof(Role), policy.Roles["c"].GetType());
+				Assert.IsType<InvalidCastException>(resolver.Failures[1]);
 			}
 			finally
 			{

@@ -13,6 +13,15 @@ using Xunit;
 
 namespace QuabeTro.Constable.Tests
 {
+	/// <summary>
+	/// A role held by whoever holds the Reviewer role.
+	/// </summary>
+	public class ReviewerLedRole : Role
+	{
+		public ReviewerLedRole(string id) : base(id) {}
+		public override bool IsMember(IPrincipal principal) { return principal.IsInRole("Reviewer"); }
+	}
+
 	public class PolicyTests
 	{
 		static AuthorizationPolicy Load(string state, params string[] roles)
@@ -149,6 +158,8 @@ namespace QuabeTro.Constable.Tests
 			Assert.True(principal.IsInRole("Author"));
 			Assert.False(principal.IsInRole("Reviewer"));
 			Assert.False(principal.IsInRole(null));
+			principal.Roles.Add(new ReviewerLedRole("Lead"));
+			Assert.False(principal.IsInRole("Lead"));
 
 			// A Windows role asks the operating system account: its primary group holds it.
 			ProcessStartInfo info = new ProcessStartInfo("id", "-gn");

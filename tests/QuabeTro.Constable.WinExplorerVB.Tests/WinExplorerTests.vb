@@ -175,6 +175,7 @@ Public Class WinExplorerTests
         review.PerformClick()
         Application.DoEvents()
         Assert.Equal("InReview", state.SelectedItem.ToString())
+        Assert.True(review.IsDisposed)
         Assert.Contains("Execute:Review: Reviewer in Released -> InReview", Find(Of TextBox)(testPanel, "ctlExecutedActionsLog").Text)
     End Sub
 

@@ -74,7 +74,8 @@ namespace QuabeTro.ComponentModel
 		/// </returns>
 		public override int GetHashCode()
 		{
-			return this._typeInfoTypeName.GetHashCode();	
+			// Upper-cased like Equals compares, so names equal but for case hash alike.
+			return this._typeInfoTypeName.ToUpper(CultureInfo.InvariantCulture).GetHashCode();	
 		}
 	}
 }

@@ -389,10 +389,11 @@ namespace QuabeTro.ComponentModel
                 // An open recording older than RecordingExpirationInterval (1500 ms by default) is
                 // dropped unrecorded and a fresh one started, so a "changing" event whose
                 // "changed" never arrived cannot keep the engine stuck in recording, where Undo,
-                // Redo and BeginUndoGroup all throw.
-                if (DateTime.Now - this._pendingUndoItemsAllocationTime > this._recordingExpirationInterval)
+                // Redo and BeginUndoGroup all throw. An active group's recording ends only with
+                // its commit or rollback.
+                if (this._activeUndoGroup == null && DateTime.Now - this._pendingUndoItemsAllocationTime > this._recordingExpirationInterval)
                 {
-                    TraceHelper.TraceWarning("Recording time expired (was allocated on {0:u}.{1}). Starting over!", this._pendingUndoItemsAllocationTime, this._pendingUndoItemsAllocationTime.Millisecond);
+                    TraceHelper.TraceWarning("Recording time expired (was allocated on {0:u}.{1:000}). Starting over!", this._pendingUndoItemsAllocationTime, this._pendingUndoItemsAllocationTime.Millisecond);
                     this.CancelPendingUndoItems();
                     this.AllocatePendingUndoItems();
                 }
@@ -418,8 +419,8 @@ namespace QuabeTro.ComponentModel
             {
                 TraceHelper.TraceVerbose("Abandoning undo manager.");
                 // When the first manager of a fresh recording declines, the empty recording is
-                // dropped so IsRecording goes back to false.
-                if (this._pendingUndoItems.Count == 0)
+                // dropped so IsRecording goes back to false; an active group keeps its recording.
+                if (this._pendingUndoItems.Count == 0 && this._activeUndoGroup == null)
                 {
                     TraceHelper.TraceVerbose("Abandoning pending items.");
                     this.CancelPendingUndoItems();
@@ -517,6 +518,8 @@ namespace QuabeTro.ComponentModel
         private void CommitPendingUndoItems()
         {
             this._undoItems.Add(this._pendingUndoItems);
+            // A new change makes the undone steps stale, so they can no longer be redone.
+            this._redoItems.Clear();
             this._pendingUndoItems = null;
             this._pendingChangingUndoItemIndex = -1;
         }

@@ -697,6 +697,10 @@ namespace QuabeTro.Constable {
                 type = Type.GetType(context.TypeName, true, true);
             }
 
+            // Only the model type expected here or a type derived from it is built.
+            if(!context.BaseType.IsAssignableFrom(type))
+                throw ExceptionHelper.GetInvalidCastException(context.BaseType, type);
+
             // Needs a public constructor whose parameters exactly match the given types, e.g.
             // (string) for named objects.
             ConstructorInfo ctor = type.GetConstructor(context.ConstructorArgumentTypes);

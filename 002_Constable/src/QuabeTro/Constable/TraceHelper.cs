@@ -106,7 +106,7 @@ namespace QuabeTro.Constable
 
 				string strMsg = String.Format(format, args);
 
-				string strTime = String.Format("{0:HH:mm:ss}.{1}", DateTime.Now, DateTime.Now.Millisecond);
+				string strTime = String.Format("{0:HH:mm:ss.fff}", DateTime.Now);
 				string strThreadId = String.Format("0x{0:X}", Thread.CurrentThread.GetHashCode());
 
 				string strMsgToOutput = String.Format("[{0}][{1}] {2}: {3}", strThreadId, strTime, strCaller, strMsg);

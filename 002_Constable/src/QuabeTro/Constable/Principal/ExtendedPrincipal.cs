@@ -1,4 +1,5 @@
 using System;
+using System.Collections;
 using System.Security.Principal;
 using QuabeTro.ComponentModel;
 using QuabeTro.Constable.Model;
@@ -57,34 +58,38 @@ namespace QuabeTro.Constable.Principal {
         }
 
         private readonly IIdentity _identity;
-        private bool _isInRoleOnStack;
+        private readonly ArrayList _rolesOnStack = new ArrayList ();
 
         public bool IsInRole (string role) {
             if (role == null) return false;
 
-            // Reentry guard: a role's IsMember may call back into IsInRole on this principal;
-            // while a check is running, nested calls answer true instead of recursing.
-            if (_isInRoleOnStack) return true;
+            // One check at a time: the list holds the roles of the running check's own thread.
+            lock (_rolesOnStack) {
+                // Reentry guard: a role's IsMember may call back into IsInRole on this principal;
+                // a nested call for a role whose check is running answers true instead of recursing,
+                // any other role is checked.
+                if (_rolesOnStack.Contains (role)) return true;
 
-            try {
-                _isInRoleOnStack = true;
+                try {
+                    _rolesOnStack.Add (role);
 
-                Role constableRole = (Role) Roles.LookupItemById (role, false);
+                    Role constableRole = (Role) Roles.LookupItemById (role, false);
 
-                // A role name not in the collection means no membership.
-                if (constableRole == null) return false;
+                    // A role name not in the collection means no membership.
+                    if (constableRole == null) return false;
 
-                IPrincipal princ = this;
+                    IPrincipal princ = this;
 
-                // Windows roles are tested against a WindowsPrincipal built from the identity so
-                // the operating-system account decides membership.
-                if (constableRole is WindowsRole && Identity is WindowsIdentity) princ = new WindowsPrincipal ((WindowsIdentity) Identity);
+                    // Windows roles are tested against a WindowsPrincipal built from the identity so
+                    // the operating-system account decides membership.
+                    if (constableRole is WindowsRole && Identity is WindowsIdentity) princ = new WindowsPrincipal ((WindowsIdentity) Identity);
 
-                return constableRole.IsMember (princ);
-            } finally {
-                // Reset even when lookup or IsMember throws, otherwise every later IsInRole call
-                // would return true.
-                _isInRoleOnStack = false;
+                    return constableRole.IsMember (princ);
+                } finally {
+                    // Removed even when lookup or IsMember throws, otherwise every later IsInRole call
+                    // for the role would return true.
+                    _rolesOnStack.Remove (role);
+                }
             }
         }
     }

@@ -19,7 +19,7 @@ namespace ConstableExample
 		static void Main(string[] args)
 		{
 			string file = args.Length > 0 ? args[0] : Path.Combine(AppDomain.CurrentDomain.BaseDirectory,
-				"../../../../../004_QuabeTroDocumentApprovalServer/src/_documentPolicy.caze");
+				"../../../../../src/QuabeTro.DocumentApproval.Server/_documentPolicy.caze");
 			AuthorizationPolicy policy = AuthorizationPolicyLoader.LoadFromFile(file);
 			policy.CurrentPrincipal = new GenericPrincipal(new GenericIdentity("alice"), new string[] { "Author" });
 			policy.CurrentState = policy.States["New"];

@@ -38,7 +38,7 @@ namespace QuabeTro.Constable.Tests
 	{
 		internal static string DocumentPolicyFile
 		{
-			get { return Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../../004_QuabeTroDocumentApprovalServer/src/_documentPolicy.caze"); }
+			get { return Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../../src/QuabeTro.DocumentApproval.Server/_documentPolicy.caze"); }
 		}
 
 		const string Small = "<authorizationPolicy id='p' currentState='s'>" +

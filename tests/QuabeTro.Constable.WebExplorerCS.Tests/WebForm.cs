@@ -26,7 +26,7 @@ namespace QuabeTro.Constable.WebExplorerCS.Tests
 			listener.Start();
 			int port = ((IPEndPoint)listener.LocalEndpoint).Port;
 			listener.Stop();
-			ProcessStartInfo info = new ProcessStartInfo(Path.Combine(root, "run-web.sh"), Path.Combine(root, "005_QuabeTroConstableWebExplorerCS/src") + " " + port);
+			ProcessStartInfo info = new ProcessStartInfo(Path.Combine(root, "run-web.sh"), Path.Combine(root, "src/QuabeTro.Constable.WebExplorerCS") + " " + port);
 			info.UseShellExecute = false;
 			info.RedirectStandardOutput = true;
 			info.RedirectStandardError = true;

@@ -174,7 +174,7 @@ namespace QuabeTro.DocumentApproval.Tests
 		public HostedDocumentServerTests(SqlServerFixture sql)
 		{
 			_sql = sql;
-			string source = Path.Combine(Hosts.Root, "004_QuabeTroDocumentApprovalServer/src");
+			string source = Path.Combine(Hosts.Root, "src/QuabeTro.DocumentApproval.Server");
 			_folder = Path.Combine(Path.GetTempPath(), "document-server-" + sql.Port);
 			Directory.CreateDirectory(Path.Combine(_folder, "bin"));
 			foreach (string file in Directory.GetFiles(Path.Combine(source, "bin")))

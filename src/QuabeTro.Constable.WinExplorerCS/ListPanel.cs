@@ -310,13 +310,13 @@ namespace QuabeTro.Constable.WinExplorerCS
 				return;
 
 			// Items are NamedObjectBase because DataBind adds only those.
-			NamedObjectBase NamedObject = (NamedObjectBase)ctlList.Items[itemIndex];
+			NamedObjectBase namedObject = (NamedObjectBase)ctlList.Items[itemIndex];
 
-			_NamedObjectEditor = new NamedObjectEditor(NamedObject);
+			_NamedObjectEditor = new NamedObjectEditor(namedObject);
 
 			_NamedObjectEditor.Deactivate += new EventHandler(_NamedObjectEditor_Deactivate); 
 
-			_NamedObjectEditor.Caption = string.Format("{0} {1}", this.Caption, NamedObject.Id);
+			_NamedObjectEditor.Caption = string.Format("{0} {1}", this.Caption, namedObject.Id);
 			// Manual start position so that the Top and Left set below are used.
 			_NamedObjectEditor.StartPosition = System.Windows.Forms.FormStartPosition.Manual;
 			

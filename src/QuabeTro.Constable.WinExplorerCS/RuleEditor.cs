@@ -33,7 +33,7 @@ namespace QuabeTro.Constable.WinExplorerCS
 		[System.Diagnostics.DebuggerStepThrough()] private void InitializeComponent()
 		{
 			this.ctlIsVisible = new System.Windows.Forms.CheckBox();
-			this.Deactivate += new System.EventHandler(this.NamedObjectEditor_Deactivate);
+			this.Deactivate += new System.EventHandler(this.RuleEditor_Deactivate);
 			this.ctlIsEnabled = new System.Windows.Forms.CheckBox();
 			this.SuspendLayout();
 			//
@@ -93,7 +93,7 @@ namespace QuabeTro.Constable.WinExplorerCS
 		/// Writes both check boxes to the rule on every deactivation, so there is no way to discard
 		/// changes.
 		/// </summary>
-		private void NamedObjectEditor_Deactivate(object sender, System.EventArgs e)
+		private void RuleEditor_Deactivate(object sender, System.EventArgs e)
 		{
 			try
 			{

@@ -15,7 +15,7 @@ namespace QuabeTro.Constable.WinExplorerCS
 		internal StatesPanel ctlStates;
 		internal ActionsPanel ctlActions;
 		internal PropertiesPanel ctlProperties;
-		internal ActionRulePanel ctlActinRules;
+		internal ActionRulePanel ctlActionRules;
 		internal PropertyRulePanel ctlPropertyRules;
 		internal System.Windows.Forms.Button ctlClearModel;
 		internal System.Windows.Forms.Button ctlResetModel;
@@ -62,7 +62,7 @@ namespace QuabeTro.Constable.WinExplorerCS
 		{
 			this.TabStrip = new System.Windows.Forms.TabControl();
 			this.TabEdit = new System.Windows.Forms.TabPage();
-			this.ctlActinRules = new QuabeTro.Constable.WinExplorerCS.ActionRulePanel();
+			this.ctlActionRules = new QuabeTro.Constable.WinExplorerCS.ActionRulePanel();
 			this.ctlPropertyRules = new QuabeTro.Constable.WinExplorerCS.PropertyRulePanel();
 			this.ctlProperties = new QuabeTro.Constable.WinExplorerCS.PropertiesPanel();
 			this.ctlActions = new QuabeTro.Constable.WinExplorerCS.ActionsPanel();
@@ -98,7 +98,7 @@ namespace QuabeTro.Constable.WinExplorerCS
 			// 
 			// TabEdit
 			// 
-			this.TabEdit.Controls.Add(this.ctlActinRules);
+			this.TabEdit.Controls.Add(this.ctlActionRules);
 			this.TabEdit.Controls.Add(this.ctlPropertyRules);
 			this.TabEdit.Controls.Add(this.ctlProperties);
 			this.TabEdit.Controls.Add(this.ctlActions);
@@ -112,17 +112,17 @@ namespace QuabeTro.Constable.WinExplorerCS
 			this.TabEdit.TabIndex = 0;
 			this.TabEdit.Text = "Edit policy";
 			// 
-			// ctlActinRules
+			// ctlActionRules
 			// 
-			this.ctlActinRules.Caption = "Action rules:";
-			this.ctlActinRules.Policy = null;
-			this.ctlActinRules.Location = new System.Drawing.Point(8, 200);
-			this.ctlActinRules.Name = "ctlActinRules";
-			this.ctlActinRules.NotificationDispatcher = null;
-			this.ctlActinRules.Size = new System.Drawing.Size(424, 200);
-			this.ctlActinRules.TabIndex = 4;
-			this.ctlActinRules.TextButtonAdd = "Add";
-			this.ctlActinRules.TextButtonRemove = "Remo&ve";
+			this.ctlActionRules.Caption = "Action rules:";
+			this.ctlActionRules.Policy = null;
+			this.ctlActionRules.Location = new System.Drawing.Point(8, 200);
+			this.ctlActionRules.Name = "ctlActionRules";
+			this.ctlActionRules.NotificationDispatcher = null;
+			this.ctlActionRules.Size = new System.Drawing.Size(424, 200);
+			this.ctlActionRules.TabIndex = 4;
+			this.ctlActionRules.TextButtonAdd = "Add";
+			this.ctlActionRules.TextButtonRemove = "Remo&ve";
 			// 
 			// ctlPropertyRules
 			// 

@@ -144,8 +144,8 @@ Public Class ListPanel
                     Not (e.Modifiers = 0 AndAlso e.KeyCode = Keys.Space) _
             Then Exit Sub
             If ctlList.SelectedIndex < 0 Then Exit Sub
-            Dim buttonPosition As Point = ctlList.Parent.PointToScreen(ctlList.Location)
-            ShowNamedObjectEditor(ctlList.SelectedIndex, buttonPosition.Y, buttonPosition.X)
+            Dim listPosition As Point = ctlList.Parent.PointToScreen(ctlList.Location)
+            ShowNamedObjectEditor(ctlList.SelectedIndex, listPosition.Y, listPosition.X)
         Catch ex As Exception
             WinExplorerHelper.ThrowError(ex)
         End Try

@@ -10,8 +10,8 @@ Imports System.Windows.Forms
 ''' and forwards change notifications to them.
 ''' </summary>
 Public Class PanelNotificationDispatcher
-    Public Sub New(ByVal panelsForm As Form, ByRef engine As AuthorizationPolicy)
-        _Policy = engine
+    Public Sub New(ByVal panelsForm As Form, ByRef policy As AuthorizationPolicy)
+        _Policy = policy
         _Form = panelsForm
 
         InitializePanels(_Form.Controls)
@@ -56,8 +56,8 @@ Public Class PanelNotificationDispatcher
         OnChange(PolicyObjectChanged.PolicyBase)
     End Sub
 
-    Public Sub OnChange(ByVal engine As AuthorizationPolicy)
-        _Policy = engine
+    Public Sub OnChange(ByVal policy As AuthorizationPolicy)
+        _Policy = policy
         InitializePanels(_Form.Controls)
 
         OnChange(PolicyObjectChanged.PolicyBase)

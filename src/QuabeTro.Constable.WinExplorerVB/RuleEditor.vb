@@ -35,7 +35,7 @@ Public Class RuleEditor
     ''' <summary>
     ''' Both flags are saved whenever focus is lost, then the window hides.
     ''' </summary>
-    Private Sub NamedObjectEditor_Deactivate(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Deactivate
+    Private Sub RuleEditor_Deactivate(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Deactivate
         Try
             _rule.IsVisible = ctlIsVisible.Checked
             _rule.IsEnabled = ctlIsEnabled.Checked

@@ -118,17 +118,17 @@ Public Class TestPanel
 
     Private Function GetExecutedActionsLogEntry(ByVal actionId As String) As String
 
-        Dim roles As ActionRuleCollection
+        Dim rules As ActionRuleCollection
         Dim selectedRole As Role
         Dim roleAsObject As Object
         Dim str As New System.Text.StringBuilder
 
-        roles = Policy.GetDefinedActionRules(VisibleOption.Visible, EnabledOption.Enabled)
+        rules = Policy.GetDefinedActionRules(VisibleOption.Visible, EnabledOption.Enabled)
         For Each roleAsObject In ctlCurrentRoles.SelectedItems
             selectedRole = CType(roleAsObject, Model.Role)
             ' Each selected role is looked up separately; roles with no matching rule add nothing,
             ' and matches are joined with no separator.
-            Dim roleRule As ActionRule = roles.Lookup(actionId, selectedRole.Id, CType(ctlCurrentState.SelectedItem, NamedObjectBase).Id)
+            Dim roleRule As ActionRule = rules.Lookup(actionId, selectedRole.Id, CType(ctlCurrentState.SelectedItem, NamedObjectBase).Id)
             If Not roleRule Is Nothing Then
                 str.Append(String.Format("{0}", roleRule.ToString))
             End If

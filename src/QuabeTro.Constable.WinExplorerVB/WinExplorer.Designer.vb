@@ -24,7 +24,7 @@ Partial Class WinExplorer
     Friend WithEvents ctlStates As StatesPanel
     Friend WithEvents ctlActions As ActionsPanel
     Friend WithEvents ctlProperties As PropertiesPanel
-    Friend WithEvents ctlActinRules As ActionRulePanel
+    Friend WithEvents ctlActionRules As ActionRulePanel
     Friend WithEvents ctlPropertyRules As PropertyRulePanel
     Friend WithEvents ctlClearModel As System.Windows.Forms.Button
     Friend WithEvents ctlResetModel As System.Windows.Forms.Button
@@ -36,7 +36,7 @@ Partial Class WinExplorer
     <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
         Me.TabStrip = New System.Windows.Forms.TabControl
         Me.TabEdit = New System.Windows.Forms.TabPage
-        Me.ctlActinRules = New QuabeTro.Constable.WinExplorerVB.ActionRulePanel
+        Me.ctlActionRules = New QuabeTro.Constable.WinExplorerVB.ActionRulePanel
         Me.ctlPropertyRules = New QuabeTro.Constable.WinExplorerVB.PropertyRulePanel
         Me.ctlProperties = New QuabeTro.Constable.WinExplorerVB.PropertiesPanel
         Me.ctlActions = New QuabeTro.Constable.WinExplorerVB.ActionsPanel
@@ -70,7 +70,7 @@ Partial Class WinExplorer
         '
         'TabEdit
         '
-        Me.TabEdit.Controls.Add(Me.ctlActinRules)
+        Me.TabEdit.Controls.Add(Me.ctlActionRules)
         Me.TabEdit.Controls.Add(Me.ctlPropertyRules)
         Me.TabEdit.Controls.Add(Me.ctlProperties)
         Me.TabEdit.Controls.Add(Me.ctlActions)
@@ -84,15 +84,15 @@ Partial Class WinExplorer
         Me.TabEdit.TabIndex = 0
         Me.TabEdit.Text = "Edit policy"
         '
-        'ctlActinRules
+        'ctlActionRules
         '
-        Me.ctlActinRules.Caption = "Action rules:"
-        Me.ctlActinRules.Location = New System.Drawing.Point(8, 200)
-        Me.ctlActinRules.Name = "ctlActinRules"
-        Me.ctlActinRules.Size = New System.Drawing.Size(424, 200)
-        Me.ctlActinRules.TabIndex = 4
-        Me.ctlActinRules.TextButtonAdd = "Add"
-        Me.ctlActinRules.TextButtonRemove = "Remo&ve"
+        Me.ctlActionRules.Caption = "Action rules:"
+        Me.ctlActionRules.Location = New System.Drawing.Point(8, 200)
+        Me.ctlActionRules.Name = "ctlActionRules"
+        Me.ctlActionRules.Size = New System.Drawing.Size(424, 200)
+        Me.ctlActionRules.TabIndex = 4
+        Me.ctlActionRules.TextButtonAdd = "Add"
+        Me.ctlActionRules.TextButtonRemove = "Remo&ve"
         '
         'ctlPropertyRules
         '

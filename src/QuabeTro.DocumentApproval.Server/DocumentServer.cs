@@ -29,7 +29,7 @@ namespace QuabeTro.DocumentApproval.Server
       try
       {
         // Mark the beginning of the execution of a server method.
-        ServerMethodEntyNotTransacted();
+        ServerMethodEntryNotTransacted();
 
         // Retrieve the application policy and execute the security action.
         AuthorizationPolicy appPolicy = LoadAppPolicy();
@@ -120,7 +120,7 @@ namespace QuabeTro.DocumentApproval.Server
       try
       {
         // Mark the beginning of the execution of a server method.
-        ServerMethodEntyNotTransacted();
+        ServerMethodEntryNotTransacted();
 
         // Read the document.
         tblDoc = DB.ReadDocument(int.Parse(id)).Tables[0];
@@ -157,7 +157,7 @@ namespace QuabeTro.DocumentApproval.Server
       try
       {
         // Mark the beginning of the execution of a server method.
-        ServerMethodEntyNotTransacted();
+        ServerMethodEntryNotTransacted();
 
         // Lookup documents.
         tblDocuments = DB.GetDocuments(
@@ -244,7 +244,7 @@ namespace QuabeTro.DocumentApproval.Server
           returnRow = DB.UpdateDocument(
             DataHelper.IntFromDB(documentRow["id"]), title, content, authorUserId, reviewerUserId,
             docPolicy.CurrentState.Id, docPolicy.CurrentState.Name).Tables[0].Rows[0];
-      };
+      }
       returnRow["state_id"] = docPolicy.CurrentState.Id;
       returnRow["state_name"] = docPolicy.CurrentState.Name;
       AttachAuthorizationPolicyToDocument(docPolicy, returnRow.Table);
@@ -320,12 +320,12 @@ namespace QuabeTro.DocumentApproval.Server
     private AuthorizationPolicy LoadPolicyFile(string fileName)
     {
       // Get the physical path to the policy file.
-      string exe = typeof(DocumentServer).Assembly.GetName(false).CodeBase;
-      string[] path = exe.Split('/');
+      string codeBase = typeof(DocumentServer).Assembly.GetName(false).CodeBase;
+      string[] path = codeBase.Split('/');
       path[path.Length - 2] = fileName;
-      string caseFile = string.Join("/", path, 0, path.Length - 1);
+      string policyFile = string.Join("/", path, 0, path.Length - 1);
 
-      return AuthorizationPolicyLoader.LoadFromFile(caseFile);
+      return AuthorizationPolicyLoader.LoadFromFile(policyFile);
     }
   }
 }

@@ -91,12 +91,12 @@ namespace QuabeTro.Constable.WinExplorerCS.Tests
 			}
 			Find<TextBox>(Panel("ctlRoles"), "ctlNewText").Text = "Editor";
 			Click(Panel("ctlRoles"), "ctlAdd");
-			Assert.Contains("Editor", Items(Find<ComboBox>(Panel("ctlActinRules"), "ctlRole")));
+			Assert.Contains("Editor", Items(Find<ComboBox>(Panel("ctlActionRules"), "ctlRole")));
 			Assert.Contains("Editor", Items(Find<ComboBox>(Panel("ctlPropertyRules"), "ctlRole")));
 
 			Click(Panel("ctlStates"), "ctlClearAll");
 			Assert.Empty(Find<ListBox>(Panel("ctlStates"), "ctlList").Items);
-			Assert.Empty(Find<ComboBox>(Panel("ctlActinRules"), "ctlTargetState").Items);
+			Assert.Empty(Find<ComboBox>(Panel("ctlActionRules"), "ctlTargetState").Items);
 			Assert.Empty(((PanelBase)Panel("ctlStates")).Policy.ActionRules);
 		}
 
@@ -119,7 +119,7 @@ namespace QuabeTro.Constable.WinExplorerCS.Tests
 		[Fact]
 		public void RulePanelsAddRemoveClearAllAndRuleEditor()
 		{
-			Control actions = Panel("ctlActinRules");
+			Control actions = Panel("ctlActionRules");
 			ListBox list = Find<ListBox>(actions, "ctlList");
 			Pick(Find<ComboBox>(actions, "ctlAction"), "Lock");
 			Pick(Find<ComboBox>(actions, "ctlRole"), "Reviewer");
@@ -160,10 +160,10 @@ namespace QuabeTro.Constable.WinExplorerCS.Tests
 		{
 			Click(_form, "ctlClearModel");
 			Assert.Empty(Find<ListBox>(Panel("ctlRoles"), "ctlList").Items);
-			Assert.Empty(Find<ListBox>(Panel("ctlActinRules"), "ctlList").Items);
+			Assert.Empty(Find<ListBox>(Panel("ctlActionRules"), "ctlList").Items);
 			Click(_form, "ctlResetModel");
 			Assert.Equal(2, Find<ListBox>(Panel("ctlRoles"), "ctlList").Items.Count);
-			Assert.Equal(13, Find<ListBox>(Panel("ctlActinRules"), "ctlList").Items.Count);
+			Assert.Equal(13, Find<ListBox>(Panel("ctlActionRules"), "ctlList").Items.Count);
 		}
 
 		[Fact]
@@ -209,7 +209,7 @@ namespace QuabeTro.Constable.WinExplorerCS.Tests
 			Assert.Contains("<role id=\"Boss\" />", Find<TextBox>(panel, "ctlCurrentXml").Text);
 			Assert.Equal(new string[] { "Boss" }, Items(Find<ListBox>(Panel("ctlRoles"), "ctlList")));
 			Assert.Equal(new string[] { "Only" }, Items(Find<ComboBox>(Panel("ctlTestPanel"), "ctlCurrentState")));
-			Assert.Empty(Find<ListBox>(Panel("ctlActinRules"), "ctlList").Items);
+			Assert.Empty(Find<ListBox>(Panel("ctlActionRules"), "ctlList").Items);
 		}
 	}
 }

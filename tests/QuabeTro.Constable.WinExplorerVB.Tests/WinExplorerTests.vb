@@ -82,7 +82,7 @@ Public Class WinExplorerTests
         Next
         Find(Of TextBox)(Panel("ctlStates"), "ctlNewText").Text = "Archived"
         Click(Panel("ctlStates"), "ctlAdd")
-        Assert.Contains("Archived", Items(Find(Of ComboBox)(Panel("ctlActinRules"), "ctlTargetState")))
+        Assert.Contains("Archived", Items(Find(Of ComboBox)(Panel("ctlActionRules"), "ctlTargetState")))
         Assert.Contains("Archived", Items(Find(Of ComboBox)(Panel("ctlTestPanel"), "ctlCurrentState")))
 
         Click(Panel("ctlRoles"), "ctlClearAll")
@@ -127,7 +127,7 @@ Public Class WinExplorerTests
         Assert.False(CType(properties, PanelBase).Policy.PropertyRules(0).IsVisible)
         Assert.True(CType(properties, PanelBase).Policy.PropertyRules(0).IsEnabled)
 
-        Dim actions As Control = Panel("ctlActinRules")
+        Dim actions As Control = Panel("ctlActionRules")
         Dim actionList As ListBox = Find(Of ListBox)(actions, "ctlList")
         Pick(Find(Of ComboBox)(actions, "ctlAction"), "Reject")
         Pick(Find(Of ComboBox)(actions, "ctlRole"), "Author")

@@ -113,8 +113,8 @@ namespace QuabeTro.ComponentModel
         }
         public void Undo()
         {
-            this.EnusureNotUndoingOrRedoing();
-            this.EnusureNotRecording();
+            this.EnsureNotUndoingOrRedoing();
+            this.EnsureNotRecording();
 
             // The flag stays set while item.Undo runs so change notifications it raises are
             // ignored; the finally clears it and raises UndoComplete even if the item throws.
@@ -157,8 +157,8 @@ namespace QuabeTro.ComponentModel
         }
         public void Redo()
         {
-            this.EnusureNotUndoingOrRedoing();
-            this.EnusureNotRecording();
+            this.EnsureNotUndoingOrRedoing();
+            this.EnsureNotRecording();
 
             this._isRedoing = true;
             try
@@ -206,8 +206,8 @@ namespace QuabeTro.ComponentModel
                 if (_isEnabled == value)
                     return;
 
-                this.EnusureNotUndoingOrRedoing();
-                this.EnusureNotRecording();
+                this.EnsureNotUndoingOrRedoing();
+                this.EnsureNotRecording();
 
                 _isEnabled = value;
             }
@@ -265,8 +265,8 @@ namespace QuabeTro.ComponentModel
         public UndoGroup BeginUndoGroup(string label)
         {
             this.EnsureEnabled();
-            this.EnusureNotUndoingOrRedoing();
-            this.EnusureNotRecording();
+            this.EnsureNotUndoingOrRedoing();
+            this.EnsureNotRecording();
 
             if (this._activeUndoGroup != null)
                 throw new UndoException(ResHelper.GetString("Err.NestedBeginUndoGroup"));
@@ -298,7 +298,7 @@ namespace QuabeTro.ComponentModel
         public void CommitUndoGroup(UndoGroup group)
         {
             this.EnsureEnabled();
-            this.EnusureNotUndoingOrRedoing();
+            this.EnsureNotUndoingOrRedoing();
 
             if (this._activeUndoGroup == null)
                 throw new UndoException(ResHelper.GetString("Err.StandaloneCommitUndoGroup"));
@@ -494,12 +494,12 @@ namespace QuabeTro.ComponentModel
                 this.RedoComplete(this, EventArgs.Empty);
         }
 
-        private void EnusureNotUndoingOrRedoing()
+        private void EnsureNotUndoingOrRedoing()
         {
             if (this.IsUndoingOrRedoing)
                 throw new UndoException(ResHelper.GetString("Err.CannotUndoWhileUndoing"));
         }
-        private void EnusureNotRecording()
+        private void EnsureNotRecording()
         {
             if (this.IsRecording)
                 throw new UndoException(ResHelper.GetString("Err.CannotUndoWhileRecording"));

@@ -49,12 +49,12 @@ internal sealed class ResHelper {
 
     private static void EnsureResMgr()
     {
-        if ((object)resourceMan != null)
+        if (resourceMan != null)
             return;
 
         lock (typeof(ResHelper))
         {
-            if ((object)resourceMan != null)
+            if (resourceMan != null)
                 return;
 
             resourceMan = new global::System.Resources.ResourceManager("Strings", typeof(ResHelper).Assembly);

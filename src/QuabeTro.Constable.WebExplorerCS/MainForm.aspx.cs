@@ -164,8 +164,7 @@ namespace QuabeTro.Constable.WebExplorerCS
 			// For example "QuabeTro.Constable.WebExplorerCS._dam.xml". The embedded resource's
 			// manifest name must match this string.
 			string resName = typeof(MainForm).Namespace + "._dam.xml";
-			AuthorizationPolicy policy = AuthorizationPolicyLoader.LoadFromXmlResource(resName);
-			return policy;
+			return AuthorizationPolicyLoader.LoadFromXmlResource(resName);
 		}
 		/// <summary>
 		/// Rebinds every list from the current policy, which drops existing selections. It ends by
@@ -655,7 +654,7 @@ namespace QuabeTro.Constable.WebExplorerCS
 					ActionRule rule = rules.Lookup (actionId, item.Text, ctlStateForView.SelectedValue);
 					if (rule != null)
 					{
-						sb.Append (string.Format ("{0}", rule.ToString()));	
+						sb.Append (rule.ToString());	
 					}
 				}
 			}

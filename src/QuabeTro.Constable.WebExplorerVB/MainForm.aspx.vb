@@ -234,15 +234,12 @@ Public Class MainForm
     ''' </summary>
     Private Function InitializeDefaultPolicy() As AuthorizationPolicy
         Dim resourceName, resourceNamespace, resourceFullName As String
-        Dim Policy As AuthorizationPolicy
 
         resourceName = "DocumentApprovalPolicy.xml"
         resourceNamespace = GetType(MainForm).Namespace
         resourceFullName = resourceNamespace & "." & resourceName
 
-        Policy = AuthorizationPolicyLoader.LoadFromXmlResource(resourceFullName)
-
-        Return Policy
+        Return AuthorizationPolicyLoader.LoadFromXmlResource(resourceFullName)
     End Function
 
     Private Sub ClearError()
@@ -527,7 +524,7 @@ Public Class MainForm
             ' Only commands raised by a Button execute an action. Any other command source in the
             ' grid is ignored.
             If TypeOf e.CommandSource Is Button Then
-                Me.ExecuteAction(CType(e.Item, TableRow).Cells(0).Text)
+                Me.ExecuteAction(e.Item.Cells(0).Text)
             End If
         Catch ex As Exception
             Me.SetError(ex)
@@ -555,7 +552,7 @@ Public Class MainForm
                 ' principal.
                 actionRule = actionRules.Lookup(actionId, item.Text, Me.ctlStateForView.SelectedValue)
                 If Not actionRule Is Nothing Then
-                    result.Append(String.Format("{0}", actionRule.ToString))
+                    result.Append(actionRule.ToString)
                 End If
             End If
         Next

@@ -67,7 +67,7 @@ namespace QuabeTro.Constable.WinExplorerCS
 		private void ListPanel_PolicyChanged(PolicyObjectChanged objectChanged)
 		{
 			// Rebinds only for an Actions change or a whole-policy change.
-			if (objectChanged == PolicyObjectChanged.Actions | objectChanged == PolicyObjectChanged.PolicyBase)
+			if (objectChanged == PolicyObjectChanged.Actions || objectChanged == PolicyObjectChanged.PolicyBase)
 				DataBind();
 		}
 		#endregion

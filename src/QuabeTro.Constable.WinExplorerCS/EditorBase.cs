@@ -78,7 +78,7 @@ namespace QuabeTro.Constable.WinExplorerCS
 
 		private void ctlCaption_MouseDown(object sender, System.Windows.Forms.MouseEventArgs e)
 		{
-			if ((e.Button == MouseButtons.Left))
+			if (e.Button == MouseButtons.Left)
 			{
 				mouseClickDown = true;
 				//save the initial form position

@@ -117,7 +117,7 @@ namespace QuabeTro.Constable.WinExplorerCS
 
 				// Only plain Enter or Space opens the editor; the same keys with Shift, Ctrl or
 				// Alt are ignored.
-				if ((e.Modifiers == Keys.None & e.KeyCode == Keys.Enter ) | (e.Modifiers == Keys.None & e.KeyCode == Keys.Space))
+				if ((e.Modifiers == Keys.None && e.KeyCode == Keys.Enter) || (e.Modifiers == Keys.None && e.KeyCode == Keys.Space))
 				{
 					if (ctlList.SelectedIndex >= 0)
 					{

@@ -56,11 +56,11 @@ namespace QuabeTro.Constable.WinExplorerCS
 		{
 			[MethodImpl(MethodImplOptions.Synchronized)] add
 			{
-				PolicyChangedEvent = (PolicyChangedEventHandler)(Delegate)System.Delegate.Combine(PolicyChangedEvent, value);
+				PolicyChangedEvent = (PolicyChangedEventHandler)Delegate.Combine(PolicyChangedEvent, value);
 			}
 			[MethodImpl(MethodImplOptions.Synchronized)] remove
 			{
-				PolicyChangedEvent = (PolicyChangedEventHandler)(Delegate)System.Delegate.Remove(PolicyChangedEvent, value);
+				PolicyChangedEvent = (PolicyChangedEventHandler)Delegate.Remove(PolicyChangedEvent, value);
 			}
 		}
 
@@ -76,7 +76,7 @@ namespace QuabeTro.Constable.WinExplorerCS
 			set
 			{
 				_Policy = value;
-				if (!(PolicyChangedEvent == null))
+				if (PolicyChangedEvent != null)
 					OnChange(PolicyObjectChanged.PolicyBase);
 			}
 		}
@@ -100,7 +100,7 @@ namespace QuabeTro.Constable.WinExplorerCS
 		/// </summary>
 		public void OnChange(PolicyObjectChanged objectChanged)
 		{
-			if (!(PolicyChangedEvent == null))
+			if (PolicyChangedEvent != null)
 				PolicyChangedEvent(objectChanged);
 		}
 	}

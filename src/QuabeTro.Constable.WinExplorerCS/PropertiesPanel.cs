@@ -68,7 +68,7 @@ namespace QuabeTro.Constable.WinExplorerCS
 		private void ListPanel_PolicyChanged(PolicyObjectChanged objectChanged)
 		{
 			// Rebinds only for a Properties change or a whole-policy change.
-			if (objectChanged == PolicyObjectChanged.Properties | objectChanged == PolicyObjectChanged.PolicyBase)
+			if (objectChanged == PolicyObjectChanged.Properties || objectChanged == PolicyObjectChanged.PolicyBase)
 				DataBind();
 		}
 		#endregion

@@ -70,7 +70,7 @@ namespace QuabeTro.Constable.WinExplorerCS
 		{
 			// The property list is refilled only for a Properties change or a whole-policy change.
 			// Other kinds are ignored here.
-			if (objectChanged == PolicyObjectChanged.Properties | objectChanged == PolicyObjectChanged.PolicyBase)
+			if (objectChanged == PolicyObjectChanged.Properties || objectChanged == PolicyObjectChanged.PolicyBase)
 				DataBindProperties();
 
 		}

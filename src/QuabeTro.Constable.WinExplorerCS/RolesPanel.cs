@@ -68,7 +68,7 @@ namespace QuabeTro.Constable.WinExplorerCS
 		private void ListPanel_PolicyChanged(PolicyObjectChanged objectChanged)
 		{
 			// Rebinds only for a Roles change or a whole-policy change.
-			if (objectChanged == PolicyObjectChanged.Roles | objectChanged == PolicyObjectChanged.PolicyBase)
+			if (objectChanged == PolicyObjectChanged.Roles || objectChanged == PolicyObjectChanged.PolicyBase)
 				DataBind();
 		}
 		#endregion

@@ -326,14 +326,14 @@ namespace QuabeTro.Constable.WinExplorerCS
 
 		private void DataBindState()
 		{
-			if ((Policy == null))
+			if (Policy == null)
 				return;
 			WinExplorerHelper.FillCombobox(ctlState, Policy.States);
 		}
 
 		private void DataBindRole()
 		{
-			if ((Policy == null))
+			if (Policy == null)
 				return;
 			WinExplorerHelper.FillCombobox(ctlRole, Policy.Roles);
 		}
@@ -350,11 +350,13 @@ namespace QuabeTro.Constable.WinExplorerCS
 		/// rebind, since roles or states can change how rules read.
 		/// </summary>
 		private void RulePanel_PolicyChanged(PolicyObjectChanged objectChanged)
-		{  if (objectChanged == PolicyObjectChanged.Roles)
-				DataBindRole(); else if (objectChanged == PolicyObjectChanged.States)
-				DataBindState(); else if (objectChanged == PolicyObjectChanged.PolicyBase)
-				DataBindAll(); else {
-			} 
+		{
+			if (objectChanged == PolicyObjectChanged.Roles)
+				DataBindRole();
+			else if (objectChanged == PolicyObjectChanged.States)
+				DataBindState();
+			else if (objectChanged == PolicyObjectChanged.PolicyBase)
+				DataBindAll();
 			DataBindRules();
 		}
 
@@ -365,7 +367,7 @@ namespace QuabeTro.Constable.WinExplorerCS
 		{
 			try 
 			{
-				if (!(ClickAdd == null))
+				if (ClickAdd != null)
 					ClickAdd(sender, e);
 				DataBindRules();
 			}
@@ -386,7 +388,7 @@ namespace QuabeTro.Constable.WinExplorerCS
 			{
 				if (SelectedIndex < 0)
 					return;
-				if (!(ClickRemove == null))
+				if (ClickRemove != null)
 					ClickRemove(sender, e);
 				DataBindRules();
 			}
@@ -407,7 +409,7 @@ namespace QuabeTro.Constable.WinExplorerCS
 			{
 				Rules.Clear();
 				Changed();			
-				if (!(ClickClearAll == null))
+				if (ClickClearAll != null)
 					ClickClearAll(sender, e);
 			}
 			catch (System.Exception ex)
@@ -426,10 +428,9 @@ namespace QuabeTro.Constable.WinExplorerCS
 			{
 				if ((((e.Modifiers == 0) && (e.KeyCode == Keys.Enter)) || ((e.Modifiers == 0) && (e.KeyCode == Keys.Space))) && ctlList.SelectedIndex >= 0)
 				{
-					Point point = new Point(0, 0);
 					// ctlList.Location is relative to this panel, so the panel converts it to the
 					// list's screen position.
-					point = ctlList.Parent.PointToScreen(ctlList.Location);
+					Point point = ctlList.Parent.PointToScreen(ctlList.Location);
 					// Show Rule editor
 					ShowRuleEditor(ctlList.SelectedIndex, point.Y, point.X);
 				}
@@ -538,9 +539,9 @@ namespace QuabeTro.Constable.WinExplorerCS
 			Debug.Assert(rule != null);
 
 			if (rule is ActionRule)
-				return Convert.ToString(((QuabeTro.Constable.Model.ActionRule)rule));
+				return rule.ToString();
 			else if (rule is PropertyRule)
-				return Convert.ToString(((QuabeTro.Constable.Model.PropertyRule)rule));
+				return rule.ToString();
 			else
 				return string.Empty;
 		}

@@ -67,7 +67,7 @@ namespace QuabeTro.Constable.WinExplorerCS
 		private void ListPanel_PolicyChanged(PolicyObjectChanged objectChanged)
 		{
 			// Rebinds only for a States change or a whole-policy change.
-			if (objectChanged == PolicyObjectChanged.States | objectChanged == PolicyObjectChanged.PolicyBase)
+			if (objectChanged == PolicyObjectChanged.States || objectChanged == PolicyObjectChanged.PolicyBase)
 				DataBind();
 		}
 

@@ -163,7 +163,7 @@ namespace QuabeTro.Constable.WinExplorerCS
 				// nothing, and matches are joined with no separator.
 				ActionRule roleRule = rules.Lookup(actionId, selectedRole.Id, ((NamedObjectBase)ctlCurrentState.SelectedItem).Id);
 				if (roleRule != null)
-					str.Append(string.Format("{0}", roleRule.ToString()));
+					str.Append(roleRule.ToString());
 			}
 
 			return string.Format("Execute:{0}", str.ToString());

@@ -282,9 +282,9 @@ Partial Public Class RulePanel
     Private Function GetRuleString(ByVal rule As RuleBase) As String
         Debug.Assert(Not rule Is Nothing)
         If TypeOf rule Is ActionRule Then
-            Return CType(rule, ActionRule).ToString()
+            Return rule.ToString()
         ElseIf TypeOf rule Is PropertyRule Then
-            Return CType(rule, PropertyRule).ToString()
+            Return rule.ToString()
         Else
             Return String.Empty
         End If

@@ -130,7 +130,7 @@ Public Class TestPanel
             ' and matches are joined with no separator.
             Dim roleRule As ActionRule = rules.Lookup(actionId, selectedRole.Id, CType(ctlCurrentState.SelectedItem, NamedObjectBase).Id)
             If Not roleRule Is Nothing Then
-                str.Append(String.Format("{0}", roleRule.ToString))
+                str.Append(roleRule.ToString)
             End If
 
         Next

@@ -156,7 +156,7 @@ namespace QuabeTro.ComponentModel
 			public override void Initialize ()
 			{
 				//前提是 Owner.Sender 为 IList
-				_originalItems = (object[])Array.CreateInstance(typeof(object), List.Count);
+				_originalItems = new object[List.Count];
 				List.CopyTo(_originalItems, 0);
 			}
 

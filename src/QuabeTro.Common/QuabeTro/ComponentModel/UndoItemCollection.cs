@@ -5,7 +5,7 @@ namespace QuabeTro.ComponentModel
 {
     public sealed class UndoItemCollection : IEnumerable, IUndoItem
     {
-        public UndoItemCollection() : this(1000) { }
+        public UndoItemCollection() : this(UndoEngine.DefaultUndoLimit) { }
         public UndoItemCollection(int limit)
         {
             this.Limit = limit;

@@ -83,7 +83,7 @@ namespace QuabeTro.Data
 			cmd.CommandType = CommandType.StoredProcedure;
 			// Arguments are read in name/value pairs, so { "@Id", 5, "@Name", "x" } gives two
 			// parameters. Each name must be a string because of the cast.
-			for (int i = 0; i + 1 <= args.GetLength(0); i += 2)
+			for (int i = 0; i + 1 <= args.Length; i += 2)
 			{
 				SqlParameter param = new SqlParameter((string)args[i], args[i+1]);
 				cmd.Parameters.Add(param);

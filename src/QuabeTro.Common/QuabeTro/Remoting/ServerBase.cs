@@ -24,7 +24,7 @@ namespace QuabeTro.Remoting
 			// Null or empty args leave EmptyTypes, which matches only a parameterless overload.
 			if (args != null && args.Length > 0)
 			{
-				argTypes = (Type[])Array.CreateInstance(typeof(Type), args.Length);
+				argTypes = new Type[args.Length];
 				ResolveArgumentTypes(method, args, argTypes);
 			}
 

@@ -116,7 +116,7 @@ namespace QuabeTro.Constable {
         }
 
         private static XmlNode GetPolicyNodeFromDocument(XmlDocument doc) {
-            XmlNode node = doc.SelectSingleNode("/authorizationPolicy");
+            XmlNode node = doc.SelectSingleNode("/" + XmlElementNames.AuthorizationPolicy);
             if(node == null)
                 throw new ArgumentException(ResHelper.GetString("Err_UnexpectedXmlElement", XmlElementNames.AuthorizationPolicy));
 
@@ -222,7 +222,7 @@ namespace QuabeTro.Constable {
 
             // Leading comments record the writing type and the machine and time of generation;
             // they are ignored when loading.
-            writer.WriteComment(ResHelper.GetString("Info_Loader_GeneratedBy", base.GetType().AssemblyQualifiedName));
+            writer.WriteComment(ResHelper.GetString("Info_Loader_GeneratedBy", GetType().AssemblyQualifiedName));
             writer.WriteComment(ResHelper.GetString("Info_Loader_GeneratedOn", Environment.MachineName, DateTime.Now.ToString(CultureInfo.InvariantCulture)));
 
             // The policy element is left open so the currentState attribute and the child elements
@@ -309,7 +309,6 @@ namespace QuabeTro.Constable {
         void WriteObjectProperties(XmlTextWriter writer, object obj, string[] excludedProps) {
             Hashtable excludedPropsHash = CreateHashtable(excludedProps);
             PropertyDescriptorCollection col = TypeDescriptor.GetProperties(obj);
-            CultureInfo invariantCulture = CultureInfo.InvariantCulture;
             foreach(PropertyDescriptor pd in col) {
                 if(excludedPropsHash.ContainsKey(pd.Name))
                     continue;
@@ -324,7 +323,7 @@ namespace QuabeTro.Constable {
                 // "MaxCount" becomes "maxCount". Loading finds properties case-insensitively, so
                 // this round-trips.
                 string propName = pd.Name.Substring(0, 1).ToLower() + pd.Name.Substring(1);
-                string propValue = Convert.ToString(value, invariantCulture);
+                string propValue = Convert.ToString(value, CultureInfo.InvariantCulture);
                 if(propValue != null)
                     writer.WriteAttributeString(propName, propValue);
             }
@@ -551,7 +550,7 @@ namespace QuabeTro.Constable {
         }
 
         object[] GetNodeAttributeValues(XmlNode node, string[] attrNames) {
-            object[] values = (object[])Array.CreateInstance(typeof(object), attrNames.Length);
+            object[] values = new object[attrNames.Length];
             if(node.Attributes == null)
                 return values;
 

@@ -11,7 +11,7 @@ namespace QuabeTro.Constable.Principal {
         /// Defaults to the Windows account of the current thread with no roles.
         /// </summary>
         public ExtendedPrincipal ()
-            : this ((IIdentity) WindowsIdentity.GetCurrent (), null) {
+            : this (WindowsIdentity.GetCurrent (), null) {
         }
 
         public ExtendedPrincipal (IIdentity identity)

@@ -9,7 +9,7 @@ Imports System.Web.UI.WebControls
 Public Class MainForm
     Inherits System.Web.UI.Page
 
-#Region "Component Wizard definitions"
+#Region " Web Form Designer Generated Code "
     <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
 
     End Sub
@@ -77,7 +77,7 @@ Public Class MainForm
     Private designerPlaceholderDeclaration As System.Object
 
     Private Sub Page_Init(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Init
-        'CODEGEN: This method call is required by the Component Wizard Designer
+        'CODEGEN: This method call is required by the Web Form Designer
         InitializeComponent()
     End Sub
 #End Region

@@ -91,10 +91,8 @@ internal sealed class TraceHelper
             }
 
             string message = string.Format(format, args);
-	string ts = 
-                string.Format("{0:HH:mm:ss.fff}", DateTime.Now);
-	string thisId = 
-                string.Format("0x{0:X}", Thread.CurrentThread.GetHashCode());
+            string ts = string.Format("{0:HH:mm:ss.fff}", DateTime.Now);
+            string thisId = string.Format("0x{0:X}", Thread.CurrentThread.GetHashCode());
 
             Trace.WriteLine(string.Format("[{0}][{1}] {2}: {3}", thisId, ts, calledBy, message), TraceCategory);
         } 

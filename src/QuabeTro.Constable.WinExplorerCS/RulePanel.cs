@@ -538,9 +538,7 @@ namespace QuabeTro.Constable.WinExplorerCS
 		{
 			Debug.Assert(rule != null);
 
-			if (rule is ActionRule)
-				return rule.ToString();
-			else if (rule is PropertyRule)
+			if (rule is ActionRule || rule is PropertyRule)
 				return rule.ToString();
 			else
 				return string.Empty;

@@ -281,9 +281,7 @@ Partial Public Class RulePanel
     ''' </summary>
     Private Function GetRuleString(ByVal rule As RuleBase) As String
         Debug.Assert(Not rule Is Nothing)
-        If TypeOf rule Is ActionRule Then
-            Return rule.ToString()
-        ElseIf TypeOf rule Is PropertyRule Then
+        If TypeOf rule Is ActionRule OrElse TypeOf rule Is PropertyRule Then
             Return rule.ToString()
         Else
             Return String.Empty
